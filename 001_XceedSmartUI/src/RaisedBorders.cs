@@ -38,10 +38,14 @@ namespace Xceed.SmartUI
       {
         return m_baseColor;
       }
-      // No repaint here; the new colour shows on the next paint.
+      // Only a real change repaints, like SingleLineBorders.Color.
       set
       {
-        m_baseColor = value;
+        if( !m_baseColor.Equals( value ) )
+        {
+          m_baseColor = value;
+          this.Refresh();
+        }
       }
     }
 

@@ -1972,11 +1972,9 @@ Description( "Indicates if the SmartItem is visible" )]
         return m_visible;
       }
 
-      // Has no effect in design mode, so designer-hosted items stay shown. EnsureVisible's Visible
-      // = true is therefore a no-op there too.
       set
       {
-        if( m_visible != value && !this.DesignMode )
+        if( m_visible != value )
           this.SetVisibleCore( value );
       }
     }
@@ -2209,6 +2207,7 @@ Description( "Indicates if the SmartItem interprets an ampersand character (&) i
         {
           m_useMnemonic = value;
           this.Refresh();
+          this.OnUseMnemonicChanged( System.EventArgs.Empty );
         }
       }
     }
@@ -2718,8 +2717,8 @@ Description( "The zero-based index of the SmartItem within its ContainingCollect
           if( value < 0 )
             throw new System.ArgumentOutOfRangeException( "Index", value, "Index must be greater or equal to zero." );
 
-          // Values above Count are clamped to Count - 1.
-          if( value > m_containingCollection.Count )
+          // Values at or above Count are clamped to Count - 1.
+          if( value >= m_containingCollection.Count )
             value = m_containingCollection.Count - 1;
 
           // In design mode the last position is kept out of reach. Example: with Count = 5 the
@@ -2750,21 +2749,21 @@ Description( "A unique string which identifies the SmartItem in its ContainingCo
         return m_key;
       }
 
-      // The duplicate check and the old-key removal apply only when there was a previous key. An
-      // empty new key is not registered. Detached items only store the value.
+      // Every new key is checked for a duplicate; the old-key removal applies only when there was a
+      // previous key. An empty new key is not registered. Detached items only store the value.
       set
       {
         if( m_key != value )
         {
           if( m_containingCollection != null )
           {
+            if( m_containingCollection.Contains( value ) )
+            {
+              throw new System.ArgumentException( "A SmartItem with Key '" + value + "' already exists in the collection.", "Key" );
+            }
+
             if( m_key != String.Empty )
             {
-              if( m_containingCollection.Contains( value ) )
-              {
-                throw new System.ArgumentException( "A SmartItem with Key '" + value + "' already exists in the collection.", "Key" );
-              }
-
               m_containingCollection.RemoveKey( m_key );
             }
 

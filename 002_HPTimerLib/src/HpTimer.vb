@@ -37,4 +37,20 @@ Public Class HpTimer
         End Set
     End Property
 
+    Public Sub New()
+        QueryPerformanceFrequency(lFreq)
+    End Sub
+
+    Public Sub StartTimer()
+        QueryPerformanceCounter(lStartTime)
+    End Sub
+
+    Public Sub StopTimer()
+        QueryPerformanceCounter(lStopTime)
+        msElapsedTime = (lStopTime - lStartTime) / lFreq
+        If mRequestType = TIMER_FORMAT.MILI_SECONDS Then
+            msElapsedTime = msElapsedTime * 1000
+        End If
+    End Sub
+
 End Class

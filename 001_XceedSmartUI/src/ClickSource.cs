@@ -1,0 +1,9 @@
+namespace Xceed.SmartUI
+{
+  public enum ClickSource
+  {
+    Code,
+    Mnemonic,
+    Mouse
+  }
+}

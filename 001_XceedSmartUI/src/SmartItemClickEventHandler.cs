@@ -1,0 +1,4 @@
+namespace Xceed.SmartUI
+{
+  public delegate void SmartItemClickEventHandler( object sender, SmartItemClickEventArgs e );
+}

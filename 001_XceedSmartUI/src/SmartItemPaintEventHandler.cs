@@ -1,0 +1,4 @@
+namespace Xceed.SmartUI
+{
+  public delegate void SmartItemPaintEventHandler( object sender, SmartItemPaintEventArgs e );
+}

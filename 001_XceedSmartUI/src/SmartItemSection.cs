@@ -1,0 +1,8 @@
+namespace Xceed.SmartUI
+{
+  public enum SmartItemSection
+  {
+    Inside,
+    DropDown
+  }
+}
