@@ -129,6 +129,7 @@ namespace Xceed.SmartUI
 
           if( m_selectedItem != null )
           {
+            m_selectedItem.CheckVirtualControlNeed();
             m_selectedItem.InvokeSelectedChanged();
             m_selectedItem.Refresh();
           }
@@ -594,28 +595,37 @@ namespace Xceed.SmartUI
 
     #region Keys
 
+    /// <summary>
+    /// The selection is held by the root control, so a drop-down's control hands its keys to the root's selected item.
+    /// </summary>
     protected override void OnKeyDown( KeyEventArgs e )
     {
       base.OnKeyDown( e );
 
-      if( m_selectedItem != null )
-        m_selectedItem.InvokeKeyDown( e );
+      SmartItem item = this.RootSmartControl.SelectedItem;
+
+      if( item != null )
+        item.InvokeKeyDown( e );
     }
 
     protected override void OnKeyPress( KeyPressEventArgs e )
     {
       base.OnKeyPress( e );
 
-      if( m_selectedItem != null )
-        m_selectedItem.InvokeKeyPress( e );
+      SmartItem item = this.RootSmartControl.SelectedItem;
+
+      if( item != null )
+        item.InvokeKeyPress( e );
     }
 
     protected override void OnKeyUp( KeyEventArgs e )
     {
       base.OnKeyUp( e );
 
-      if( m_selectedItem != null )
-        m_selectedItem.InvokeKeyUp( e );
+      SmartItem item = this.RootSmartControl.SelectedItem;
+
+      if( item != null )
+        item.InvokeKeyUp( e );
     }
 
     /// <summary>
@@ -626,10 +636,11 @@ namespace Xceed.SmartUI
       if( ( keyData & ~Keys.Shift ) == Keys.Tab )
       {
         bool forward = ( keyData & Keys.Shift ) == Keys.None;
+        SmartItem selectedItem = this.RootSmartControl.SelectedItem;
         ArrayList items = new ArrayList();
         this.AddShownItems( items, m_items );
 
-        int index = items.IndexOf( m_selectedItem );
+        int index = items.IndexOf( selectedItem );
 
         if( index < 0 && !forward )
           index = items.Count;
@@ -638,7 +649,7 @@ namespace Xceed.SmartUI
         {
           SmartItem item = ( SmartItem )items[ i ];
 
-          if( item.AllowTabStopInternal( m_selectedItem, forward ) )
+          if( item.AllowTabStopInternal( selectedItem, forward ) )
           {
             item.Select();
             return true;
@@ -685,8 +696,10 @@ namespace Xceed.SmartUI
     {
       base.OnEnter( e );
 
-      if( m_selectedItem != null )
-        m_selectedItem.InvokeEnter();
+      SmartItem item = this.RootSmartControl.SelectedItem;
+
+      if( item != null )
+        item.InvokeEnter();
     }
 
     protected override void OnLeave( EventArgs e )
@@ -697,8 +710,10 @@ namespace Xceed.SmartUI
       {
         base.OnLeave( e );
 
-        if( m_selectedItem != null )
-          m_selectedItem.InvokeLeave();
+        SmartItem item = this.RootSmartControl.SelectedItem;
+
+        if( item != null )
+          item.InvokeLeave();
       }
       finally
       {
