@@ -67,7 +67,6 @@ namespace Xceed.SmartUI
             m_borders.SetSmartControl( this );
 
           m_items.Refresh();
-          this.Invalidate();
         }
       }
     }
