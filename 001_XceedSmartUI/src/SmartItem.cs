@@ -2749,21 +2749,21 @@ Description( "A unique string which identifies the SmartItem in its ContainingCo
         return m_key;
       }
 
-      // Every new key is checked for a duplicate; the old-key removal applies only when there was a
-      // previous key. An empty new key is not registered. Detached items only store the value.
+      // The duplicate check and the old-key removal apply only when there was a previous key. An
+      // empty new key is not registered. Detached items only store the value.
       set
       {
         if( m_key != value )
         {
           if( m_containingCollection != null )
           {
-            if( m_containingCollection.Contains( value ) )
-            {
-              throw new System.ArgumentException( "A SmartItem with Key '" + value + "' already exists in the collection.", "Key" );
-            }
-
             if( m_key != String.Empty )
             {
+              if( m_containingCollection.Contains( value ) )
+              {
+                throw new System.ArgumentException( "A SmartItem with Key '" + value + "' already exists in the collection.", "Key" );
+              }
+
               m_containingCollection.RemoveKey( m_key );
             }
 
