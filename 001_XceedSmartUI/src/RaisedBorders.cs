@@ -56,10 +56,10 @@ namespace Xceed.SmartUI
       e.SmartPaint.DrawBorder(
         m_baseColor,
         ControlPaint.DarkDark( m_baseColor ),
-        new Rectangle( 0, 0, e.Bounds.Width, e.Bounds.Height ) );
+        e.Bounds );
 
-      // One pixel in on every side: a 100x20 area gives 1,1,98,18.
-      Rectangle innerRectangle = new Rectangle( 1, 1, e.Bounds.Width - 2, e.Bounds.Height - 2 );
+      // One pixel in on every side: a 100x20 area at 0,0 gives 1,1,98,18.
+      Rectangle innerRectangle = new Rectangle( e.Bounds.X + 1, e.Bounds.Y + 1, e.Bounds.Width - 2, e.Bounds.Height - 2 );
 
       e.SmartPaint.DrawBorder(
         ControlPaint.LightLight( m_baseColor ),
