@@ -974,14 +974,14 @@ Description( "Raised when a key is released while the SmartItem has focus." )]
     /// </summary>
     internal void CalcNewSize( Graphics g )
     {
-      System.Drawing.Font hasFont = null;
+      System.Drawing.Font font = null;
 
       if( this.HasMouseOver )
-        hasFont = this.OverFont;
+        font = this.OverFont;
       else
-        hasFont = this.Font;
+        font = this.Font;
 
-      if( m_containingCollection != null && hasFont != null )
+      if( m_containingCollection != null && font != null )
       {
         Size size = Size.Empty;
 
@@ -998,7 +998,7 @@ Description( "Raised when a key is released while the SmartItem has focus." )]
             stringFormat.HotkeyPrefix = HotkeyPrefix.None;
           }
 
-          size = this.CalculateSize( g, hasFont, stringFormat );
+          size = this.CalculateSize( g, font, stringFormat );
         }
 
         // Adds 13 pixels of width for the design adornment (border and drop-down arrow), with a
