@@ -810,7 +810,7 @@ Browsable( true ),
 Description( "Raised when the SmartItem is painted." )]
     public event SmartItemPaintEventHandler Paint;
 
-    #endregion PaintEvent event
+    #endregion Paint event
 
     #region KeyDown event
 
